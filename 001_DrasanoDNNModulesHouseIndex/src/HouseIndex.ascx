@@ -1,0 +1,2 @@
+<%@ Control Inherits="Drasano.DNN.Modules.HouseIndex.HouseIndex" %>
+<asp:Literal ID="litIndex" runat="server" />

@@ -1,0 +1,2 @@
+<%@ Control Inherits="MelmeTra.DNN.Modules.HouseIndex.HouseIndex" %>
+<asp:Literal ID="litIndex" runat="server" />
