@@ -167,7 +167,7 @@ Partial Public Class HouseIndex
                 If (PortalSettings.DesktopTabs IsNot Nothing) Then
                     ' Loop through each item 
                     htmTableOfContents.Append("<ul class=""" & CssClassName("PageList") & """>")
-                    For Each objitem As Entities.Tabs.TabInfo In PortalSettings.DesktopTabs
+                    For Each objitem As Entities.Tabs.TabInfo In SortTabs(PortalSettings.DesktopTabs)
                         ' Check if it is the root tab and not deleted
                         If (objitem.ParentId < 1 And Not objitem.IsDeleted) Then
                             htmTableOfContents.Append(RenderTab(objitem.TabID))
@@ -181,7 +181,7 @@ Partial Public Class HouseIndex
                 If (colTabs IsNot Nothing) Then
                     ' Loop through each item 
                     htmTableOfContents.Append("<ul class=""" & CssClassName("PageList") & """>")
-                    For Each objitem As Entities.Tabs.TabInfo In colTabs
+                    For Each objitem As Entities.Tabs.TabInfo In SortTabs(colTabs)
                         ' Check if it is the root tab and not deleted
                         If (objitem.ParentId < 1 And Not objitem.IsDeleted) Then
                             htmTableOfContents.Append(RenderTab(objitem.TabID))
@@ -227,7 +227,7 @@ Partial Public Class HouseIndex
             htmOutput.Append("<ul>" & vbCrLf)
             If (colTabs IsNot Nothing) Then
                 ' Loop through each item 
-                For Each objitem As Entities.Tabs.TabInfo In colTabs
+                For Each objitem As Entities.Tabs.TabInfo In SortTabs(colTabs)
                     ' Only render a Tab item if it is Visible
                     If (Not objitem.IsDeleted And ((objitem.IsVisible) Or ShowHidden) AndAlso objitem.Level = intParentLevel + 1) Then
                         htmOutput.Append(RenderTab(objitem.TabID))
@@ -371,6 +371,26 @@ Partial Public Class HouseIndex
     Public Function GetCssClass() As String
         ' Unlike CssClassName, this value is not HTML-attribute-encoded.
         Return CssClassPrefix & "PageList"
+    End Function
+
+    ''' -----------------------------------------------------------------------------
+    ''' <summary>
+    ''' SortTabs orders the tabs of one list level by tab name when SortByTabName is set
+    ''' </summary>
+    ''' <param name="colTabs">
+    ''' The tabs of one list level.
+    ''' </param>
+    ''' <returns>
+    ''' The tabs in name order, or the list itself in portal order.
+    ''' </returns>
+    ''' -----------------------------------------------------------------------------
+    Private Function SortTabs(ByVal colTabs As System.Collections.ArrayList) As System.Collections.IEnumerable
+        If SortByTabName Then
+            ' OrderBy yields a sorted copy, so a shared list such as PortalSettings.DesktopTabs
+            ' keeps its order.
+            Return colTabs.Cast(Of Entities.Tabs.TabInfo)().OrderBy(Function(objTab) objTab.TabName)
+        End If
+        Return colTabs
     End Function
 
     Private Function CssClassName(ByVal name As String) As String

@@ -136,7 +136,7 @@ Public Class HouseIndex
                 'load full admin tab list of current or selected layout
                 If Not (PortalSettings.DesktopTabs Is Nothing) Then
                     strOut.Append("<ul>")
-                    For Each objTab In PortalSettings.DesktopTabs
+                    For Each objTab In SortTabs(PortalSettings.DesktopTabs)
                         ' Only top-level tabs start the tree, since deeper tabs are reached
                         ' through RenderTab. ParentId below 1 takes both 0 and -1.
                         If objTab.ParentId < 1 And Not objTab.IsDeleted Then
@@ -153,7 +153,7 @@ Public Class HouseIndex
                 Dim tab As TabInfo
                 If Not (tabs Is Nothing) Then
                     strOut.Append("<ul>")
-                    For Each tab In tabs
+                    For Each tab In SortTabs(tabs)
                         If tab.ParentId < 1 And Not tab.IsDeleted Then
                             strOut.Append(RenderTab(tab.TabID))
                         End If
@@ -185,7 +185,7 @@ Public Class HouseIndex
 
             strOut.Append("<ul>" & Constants.vbCrLf)
             If Not (arrTabs Is Nothing) Then
-                For Each objTab In arrTabs
+                For Each objTab In SortTabs(arrTabs)
                     ' Deleted tabs are always skipped, and hidden ones are skipped only when
                     ' ShowHidden is off.
                     If Not objTab.IsDeleted And (objTab.IsVisible Or ShowHidden) Then
@@ -263,6 +263,15 @@ Public Class HouseIndex
         Catch exc As Exception
             ProcessModuleLoadException(Me, exc)
         End Try
+    End Function
+
+    ' With SortByTabName on, one list level in order of page name. The sorted copy leaves the
+    ' list itself, such as PortalSettings.DesktopTabs, in portal order.
+    Private Function SortTabs(ByVal tabs As ArrayList) As IEnumerable
+        If SortByTabName Then
+            Return tabs.Cast(Of TabInfo).OrderBy(Function(tab) tab.TabName)
+        End If
+        Return tabs
     End Function
 
     Private Function RenderModuleList(ByVal tabId As Integer) As String

@@ -78,7 +78,7 @@ Public Class HouseIndexTests
         Dim response As HttpResponseMessage = Host.Client.PostAsync("Default.aspx?tabid=100&mid=9&ctl=Settings", New FormUrlEncodedContent(posted)).Result
         Assert.Equal("/Default.aspx?tabid=100", response.RequestMessage.RequestUri.PathAndQuery)
         Dim html As String = response.Content.ReadAsStringAsync().Result
-        Assert.Equal("[Zed [Yew Fir Ash] Hidden Admin Index]", Host.Outline(html))
+        Assert.Equal("[Admin Hidden Index Zed [Ash Fir Yew]]", Host.Outline(html))
         Assert.Contains($"<li class=""x{Word(part)}Item"">", html)
         Assert.DoesNotContain("Last", html)
         Assert.DoesNotContain("tree", html)
@@ -115,5 +115,14 @@ Public Class HouseIndexTests
         Dim c As String = "a&quot;&lt;" & Word(part)
         Assert.Contains($"<li class=""{c}Item""><a href=""/Default.aspx?tabid=1""><span class=""{c}Name"">Plain</span></a><span class=""{c}Modules""><br/>{vbCrLf}… A, B</span>", html)
         Assert.Contains($"<span class=""{c}Name"">Tagged</span></a> (<span class=""{c}Keywords"">k</span>)<span class=""{c}Modules""></span>", html)
+    End Sub
+
+    <Theory, InlineData("Drasano"), InlineData("MelmeTra")>
+    Public Sub SortByPageNameOrdersEachListLevel(part As String)
+        Dim tabs As String = "<tab id='1' name='Zeta'><tab id='2' name='Yak' /><tab id='3' name='Ant' /></tab><tab id='4' name='Alpha' /><tab id='5' name='Mid' />"
+        Host.WritePortal(part, tabs, Setting("SortByTabName", "True"))
+        Assert.Equal("[Alpha Mid Zeta [Ant Yak]]", Host.Outline(Host.GetPage()))
+        Host.WritePortal(part, tabs, Setting("SortByTabName", "False"))
+        Assert.Equal("[Zeta [Yak Ant] Alpha Mid]", Host.Outline(Host.GetPage()))
     End Sub
 End Class
