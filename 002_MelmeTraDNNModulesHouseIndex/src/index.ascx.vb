@@ -183,7 +183,7 @@ Public Class HouseIndex
 
             Dim arrTabs As ArrayList = objTabs.GetTabsByParentId(parentId)
 
-            strOut.Append("<ul>" & Constants.vbCrLf)
+            strOut.Append("<ul>" & vbCrLf)
             If Not (arrTabs Is Nothing) Then
                 For Each objTab In SortTabs(arrTabs)
                     ' Deleted tabs are always skipped, and hidden ones are skipped only when
@@ -197,7 +197,7 @@ Public Class HouseIndex
                     End If
                 Next
             End If
-            strOut.Append("</ul>" & Constants.vbCrLf)
+            strOut.Append("</ul>" & vbCrLf)
 
             RenderTabList = strOut.ToString
 
@@ -250,7 +250,7 @@ Public Class HouseIndex
                 If objTabs.GetTabsByParentId(objTab.TabID).Count > 0 Then
                     strOut.Append(vbCrLf & RenderTabList(objTab.TabID))
                 End If
-                strOut.Append("</li>" & Constants.vbCrLf)
+                strOut.Append("</li>" & vbCrLf)
 
             Else
 
