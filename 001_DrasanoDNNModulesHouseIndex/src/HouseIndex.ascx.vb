@@ -211,7 +211,7 @@ Partial Public Class HouseIndex
     Private Function RenderTabList(ByVal parentId As Integer) As String
         Try
             Dim htmOutput As New StringBuilder
-            Dim objTabinfo As New Entities.Tabs.TabInfo
+            Dim objTabinfo As Entities.Tabs.TabInfo
             Dim objTabcontroller As New Entities.Tabs.TabController
             Dim colTabs As System.Collections.ArrayList
             Dim intParentLevel As Integer
@@ -260,7 +260,7 @@ Partial Public Class HouseIndex
     Private Function RenderTab(ByVal itemId As Integer) As String
         Try
             Dim htmItem As New StringBuilder
-            Dim objTabinfo As New Entities.Tabs.TabInfo
+            Dim objTabinfo As Entities.Tabs.TabInfo
             Dim objTabcontroller As New Entities.Tabs.TabController
             Dim htmText As String
 

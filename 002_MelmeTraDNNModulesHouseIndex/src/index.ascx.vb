@@ -175,7 +175,7 @@ Public Class HouseIndex
 
             Dim strOut As New StringBuilder
             Dim objTabs As New TabController
-            Dim objTab As New TabInfo
+            Dim objTab As TabInfo
 
             objTab = objTabs.GetTab(parentId)
 
@@ -211,7 +211,7 @@ Public Class HouseIndex
 
             Dim strOut As New StringBuilder
             Dim objTabs As New TabController
-            Dim objTab As New TabInfo
+            Dim objTab As TabInfo
             Dim tabname As String
 
             objTab = objTabs.GetTab(itemId)
