@@ -157,7 +157,6 @@ Partial Public Class HouseIndex
         Try
             Dim htmTableOfContents As New StringBuilder
             Dim colTabs As System.Collections.ArrayList
-            Dim objTabs As New Entities.Tabs.TabController
 
             ' The admin branch walks every desktop tab without the GetPortalTabs filter, so
             ' ShowHidden does not limit which root tabs appear here. Per-user access is still

@@ -126,7 +126,6 @@ Public Class HouseIndex
         Try
 
             Dim strOut As New StringBuilder
-            Dim objTabs As New TabController
             Dim objTab As TabInfo
 
             ' This branch takes the top level straight from DesktopTabs without the ShowHidden
