@@ -2,7 +2,7 @@ Imports System.Net.Http
 Imports Xunit
 
 ''' <summary>
-''' The jobs of both parts, each run through the host page as a visitor's browser would, and the
+''' What both parts do, each run through the host page as a visitor's browser would, and the
 ''' rules they rest on. Every test writes its own portal and requests the hidden page 100, which
 ''' holds the part's site index.
 ''' </summary>
